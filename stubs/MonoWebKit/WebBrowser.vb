@@ -18,6 +18,7 @@ Namespace Mono.WebKit
         Inherits ContextBoundObject
     End Class
 
+    ' Makes a new WebBrowser a proxy of the interface: one of the class itself fails when the control's finalizer calls it.
     <AttributeUsage(AttributeTargets.Class)>
     Public Class EngineAttribute
         Inherits ProxyAttribute
