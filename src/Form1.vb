@@ -8,16 +8,13 @@ Public Class Form1
     Private Sub DownloadFiles()
         Dim Proc As String = "Ramp 7.0 Startup Program Form1 Sub DownloadFiles()"
         Dim Section As String = " Dim "
-        Dim RV As Integer = "1"
         Dim LVF As String = ""
         Dim LF As String = ""
         Dim LV As String = ""
         Dim AV As String = ""
         Dim SP As Long = 0
         Dim EP As Long = 0
-        Dim Exists As Boolean = False
         Dim App As String = ""
-        Dim Resp As System.Net.HttpWebResponse = Nothing
         Dim client As System.Net.WebClient
         Dim wv As String = ""
         Dim DF As Boolean = False
