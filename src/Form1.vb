@@ -21,7 +21,7 @@ Public Class Form1
         Dim lv1 As String = "0"
         Dim RequestExitProg As Boolean = False
         client = New System.Net.WebClient()
-        Dim Z As String = ""
+        Dim WebVersionHtml As String = ""
         gD = True
         Section = " Define Application Folder as APF "
         Try
@@ -113,21 +113,21 @@ Public Class Form1
             While Not WebBrowser1.ReadyState = WebBrowserReadyState.Complete
                 Application.DoEvents()
             End While
-            Z = WebBrowser1.Document.Body.InnerHtml
-            P("WebVersion html = " & Z)
+            WebVersionHtml = WebBrowser1.Document.Body.InnerHtml
+            P("WebVersion html = " & WebVersionHtml)
             Section = " Create the WebVersion.txt file. "
             P("Create the WebVersion.txt file.")
             LF = APF & "\WebVersion.txt"
             FileClose(1)
             FileOpen(1, LF, OpenMode.Output)
-            Print(1, Z)
+            Print(1, WebVersionHtml)
             FileClose(1)
             P("WebVersion.txt file creation complete")
             Section = " Compare Local and Web Versions "
             P("Compare Local and Web Versions")
-            SP = InStr(1, Z, "Rel=") + 4
-            EP = InStr(1, Z, ",")
-            wv = Mid(Z, SP, EP - SP)
+            SP = InStr(1, WebVersionHtml, "Rel=") + 4
+            EP = InStr(1, WebVersionHtml, ",")
+            wv = Mid(WebVersionHtml, SP, EP - SP)
             P("WebVersion = " & wv)
             P("Local Version = " & lv1)
             If wv <> lv1 Then
