@@ -235,11 +235,7 @@ StartDownload:
         DownloadFiles()
     End Sub
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
-        Dim App As String = ""
-
-
-        App = Dir(APF & "\LocalVersion.txt", FileAttribute.Normal)
-        If App <> "" Then
+        If Dir(APF & "\LocalVersion.txt", FileAttribute.Normal) <> "" Then
             End
 
         End If
