@@ -1,4 +1,4 @@
-' Each job of the startup program, through the built TalvoLix.exe started under Mono as a user starts it
+' What the startup program does, through the built TalvoLix.exe started under Mono as a user starts it
 ' (DISPLAY at Xvfb), with the update server stand-in on this machine reached through http_proxy.
 Public Class StartupTests
 
